@@ -484,7 +484,7 @@ Public Class FitsGrid
         Return lsValue
     End Function
 
-    Public Sub LoadRowByRecordSet(ByVal pRS As RMRST, Optional ByVal piRow As Integer = -1, Optional ByVal pbColName As Boolean = False)
+    Public Sub LoadRowByRecordSet(ByVal pRS As IRecordSetBase, Optional ByVal piRow As Integer = -1, Optional ByVal pbColName As Boolean = False)
         ' Only the current record is copied and the record set is not advanced. At EOF nothing
         ' happens and no row is added.
         If pRS.EOF Then

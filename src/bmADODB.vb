@@ -136,7 +136,7 @@ L1:
             Case "ACCESS"
                 If getNoMDB(psNoCode, psNoBy, piNoNext, psNoStr, pCnt) = False Then
                     vErrMsg = _T("編號程序錯誤") & "-NoCode:" & psNoCode & "/NoBy:" & psNoBy
-                    WriteAPLog(My.Application.Info.AssemblyName, "getNo_MDB", vErrMsg, Nothing)
+                    WriteAPLog(My.Application.Info.AssemblyName, "getNo_MDB", vErrMsg)
                     Return False
                 End If
             Case "PG_SQL"
@@ -145,7 +145,7 @@ L1:
                 rs = pCnt.Execute(vSQL)
                 If rs.EOF Then
                     vErrMsg = _T("編號程序錯誤") & "-NoCode:" & psNoCode & "/NoBy:" & psNoBy
-                    WriteAPLog(My.Application.Info.AssemblyName, "getNo_PGSQL", vErrMsg, Nothing)
+                    WriteAPLog(My.Application.Info.AssemblyName, "getNo_PGSQL", vErrMsg)
                     Return False
                 End If
                 piNoNext = Val(rs.Fields("pnonext").Value & "")
@@ -153,7 +153,7 @@ L1:
             Case "MS_SQL"
                 If getNoNext(psNoCode, psNoBy, piNoNext, psNoStr, pCnt) = False Then
                     vErrMsg = _T("編號程序錯誤") & "-NoCode:" & psNoCode & "/NoBy:" & psNoBy
-                    WriteAPLog(My.Application.Info.AssemblyName, "getNo_MSSQL", vErrMsg, Nothing)
+                    WriteAPLog(My.Application.Info.AssemblyName, "getNo_MSSQL", vErrMsg)
                     Return False
                 End If
                 Debug.Print(piNoNext)
