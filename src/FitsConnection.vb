@@ -46,7 +46,6 @@ Public Class FitsConnection
             mCnt = Nothing
             Return False
         End Try
-        msCntStr = psConnectionString
         Call SetDBType(msCntStr)
         Return True
     End Function
@@ -358,7 +357,7 @@ LOCAL_ERR:
                 End If
                 rs = mCnt.Execute(SQL)
                 If rs.EOF = True Then
-                    Return False
+                    Return ""
                 End If
                 Dim sCode As String = rs("Code").Value & ""
                 rs.Close()
