@@ -513,7 +513,7 @@ Namespace C1.Win.C1FlexGrid.Classic
             Dim bFixed As Boolean = (pFlags And FileFlags.IncludeFixedCells) <> 0
             Dim iRow0 As Integer = If(bFixed, 0, FixedRows), iCol0 As Integer = If(bFixed, 0, FixedCols)
             Rows = iRow0 + pTable.Count
-            Cols = Math.Max(Cols, iCol0 + If(pTable.Count = 0, 0, pTable.Max(Function(l) l.Count)))
+            Cols = iCol0 + If(pTable.Count = 0, 0, pTable.Max(Function(l) l.Count))
             For r As Integer = 0 To pTable.Count - 1
                 For c As Integer = 0 To pTable(r).Count - 1
                     Item(iRow0 + r, iCol0 + c) = pTable(r)(c)
