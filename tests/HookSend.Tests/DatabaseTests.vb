@@ -181,9 +181,9 @@ Public Class DatabaseTests
         Dim cn As FitsConnection = NewLibraryDb()
         gUserID = "U1"
         cn.WriteAPLog("PROG1", "why", "what happened")
-        Dim rs As FitsRS = cn.Execute("select UserID, LoginWS, ProgID, ActionID, LogMsg, Remark, FileDate from xxAPLOG")
-        Assert.Equal("U1|" & Environment.MachineName & "|PROG1|" & Format(Today, "yyyyMMdd") & "|what happened|why", rs.WriteToLine(False, "|").Substring(0, rs.WriteToLine(False, "|").LastIndexOf("|")))
-        Assert.InRange(CDate(rs("FileDate")), Now.AddMinutes(-1), Now.AddMinutes(1))
+        Dim rs As FitsRS = cn.Execute("select UserID, LoginWS, ProgID, ActionID, LogMsg, Remark from xxAPLOG")
+        Assert.Equal("U1|" & Environment.MachineName & "|PROG1|" & Format(Today, "yyyyMMdd") & "|what happened|why", rs.WriteToLine(False, "|"))
+        Assert.InRange(CDate(cn.Execute("select FileDate from xxAPLOG")(0)), Now.AddMinutes(-1), Now.AddMinutes(1))
     End Sub
 
     <Fact>

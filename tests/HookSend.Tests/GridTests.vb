@@ -84,6 +84,9 @@ Public Class GridTests
         grid.RemoveCol(1)
         Assert.Equal(2, grid.Cols)
         Assert.Equal(1, grid.ColumnIndex("name"))
+        grid.FormatString = "<Left|Plain"
+        Assert.Equal("Left|Plain", grid.FormatString)
+        Assert.Equal(TextAlignEnum.LeftCenter, grid.ColAlign(0))
     End Sub
 
     <Fact>
