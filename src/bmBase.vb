@@ -35,8 +35,9 @@ Public Module bmBase
             sLine = sLine.Trim
             If sLine.StartsWith("[") AndAlso sLine.EndsWith("]") Then
                 sSection = sLine.Substring(1, sLine.Length - 2).Trim
-            ElseIf sSection = psSection AndAlso sLine.Contains("=") AndAlso Not sLine.StartsWith(";") Then
-                If sLine.Substring(0, sLine.IndexOf("=")).Trim = psKey Then Return sLine.Substring(sLine.IndexOf("=") + 1).Trim
+            ElseIf sSection = psSection AndAlso sLine.IndexOf("=") > 0 AndAlso Not sLine.StartsWith(";") Then
+                Dim iEq As Integer = sLine.IndexOf("=")
+                If sLine.Substring(0, iEq).Trim = psKey Then Return sLine.Substring(iEq + 1).Trim
             End If
         Next
         Return ""

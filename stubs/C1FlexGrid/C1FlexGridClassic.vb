@@ -360,8 +360,8 @@ Namespace C1.Win.C1FlexGrid.Classic
                         If Double.TryParse(sA, dA) AndAlso Double.TryParse(sB, dB) Then Return dA.CompareTo(dB)
                         Return String.Compare(sA, sB, StringComparison.CurrentCultureIgnoreCase)
                     End Function
-                Dim oSorted As IEnumerable(Of GridRow) = oData.OrderBy(Function(r) r, Comparer(Of GridRow).Create(oComparer))
-                If value = SortSettings.flexSortGenericDescending Then oSorted = oData.OrderByDescending(Function(r) r, Comparer(Of GridRow).Create(oComparer))
+                Dim oOrder As IComparer(Of GridRow) = Comparer(Of GridRow).Create(oComparer)
+                Dim oSorted As IEnumerable(Of GridRow) = If(value = SortSettings.flexSortGenericDescending, oData.OrderByDescending(Function(r) r, oOrder), oData.OrderBy(Function(r) r, oOrder))
                 mRows = mRows.Take(FixedRows).Concat(oSorted.ToList()).ToList()
                 Invalidate()
             End Set
