@@ -65,9 +65,9 @@ Public Module bmFitsFTP
         Return If(psDir = "", "", psDir & "/")
     End Function
 
-    ''' <summary>Sends one request; the server's reply is kept for InternetGetLastResponseInfo.</summary>
+    ''' <summary>Sends one request, each name in the path escaped so that it reaches the server as it is; the server's reply is kept for InternetGetLastResponseInfo.</summary>
     Private Function Request(ByVal pSession As FtpSession, ByVal psPath As String, ByVal psMethod As String, Optional ByVal psRenameTo As String = "", Optional ByVal pUpload As Stream = Nothing, Optional ByVal pDownload As Stream = Nothing) As String
-        Dim oRequest As FtpWebRequest = CType(WebRequest.Create(New Uri("ftp://" & pSession.Host & ":" & pSession.Port & "/" & psPath)), FtpWebRequest)
+        Dim oRequest As FtpWebRequest = CType(WebRequest.Create(New Uri("ftp://" & pSession.Host & ":" & pSession.Port & "/" & String.Join("/", psPath.Split("/"c).Select(AddressOf Uri.EscapeDataString)))), FtpWebRequest)
         oRequest.Method = psMethod
         oRequest.Credentials = pSession.Credentials
         oRequest.UsePassive = pSession.Passive

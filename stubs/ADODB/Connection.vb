@@ -105,6 +105,8 @@ Public Class Connection
         Dim sSQL As String = psSQL
         ' Jet's @@IDENTITY is the row id that the connection's last INSERT made.
         If mJet Then sSQL = System.Text.RegularExpressions.Regex.Replace(sSQL, "@@IDENTITY", "last_insert_rowid()", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+        ' Jet's #date# and #date time# literals, outside quoted text, become the text kept for a date.
+        If mJet Then sSQL = System.Text.RegularExpressions.Regex.Replace(sSQL, "'(?:[^']|'')*'|#([^#']+)#", AddressOf JetDate)
         Dim rs As New Recordset
         Using cmd As New SqliteCommand(sSQL, mDb)
             If pValues IsNot Nothing Then
@@ -127,6 +129,12 @@ Public Class Connection
         If pValue Is Nothing Then Return DBNull.Value
         If TypeOf pValue Is Date Then Return CDate(pValue).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
         Return pValue
+    End Function
+
+    Private Shared Function JetDate(ByVal pMatch As System.Text.RegularExpressions.Match) As String
+        Dim dDate As Date
+        If Not pMatch.Groups(1).Success OrElse Not Date.TryParse(pMatch.Groups(1).Value, CultureInfo.InvariantCulture, DateTimeStyles.None, dDate) Then Return pMatch.Value
+        Return "'" & ToDbValue(dDate) & "'"
     End Function
 
     Private Shared Function ParseConnectionString(ByVal psConnectionString As String) As Dictionary(Of String, String)

@@ -61,34 +61,34 @@ Public Class FtpTests
         Assert.True(ftp.Open())
         Assert.True(ftp.MKDir(sMode))
         Assert.True(ftp.ChDir(sMode))
-        For Each sName As String In {"a.txt", "b.txt", "c.dat"}
+        For Each sName As String In {"a.txt", "b#1.txt", "c 50%41.dat"}
             File.WriteAllText(Path.Combine(sLocal, sName), "content of " & sName)
             Assert.True(ftp.PutFile(Path.Combine(sLocal, sName), sName))
         Next
-        Assert.Equal("content of b.txt", File.ReadAllText(Path.Combine(mServer.Root, sMode, "b.txt")))
+        Assert.Equal("content of b#1.txt", File.ReadAllText(Path.Combine(mServer.Root, sMode, "b#1.txt")))
         Dim oList As New List(Of String)
         Assert.True(ftp.ListFile("*.txt", oList))
-        Assert.Equal({"a.txt", "b.txt"}, oList.OrderBy(Function(s) s).ToArray())
+        Assert.Equal({"a.txt", "b#1.txt"}, oList.OrderBy(Function(s) s).ToArray())
         ' ListFile ends its search by logging in again, back in the login folder.
         Assert.True(ftp.ChDir(sMode))
 
         Dim sDown As String = NewFolder()
-        File.WriteAllText(Path.Combine(sDown, "c.dat"), "old")
-        Assert.True(ftp.GetFile(sDown, "c.dat"))
-        Assert.Equal("content of c.dat", File.ReadAllText(Path.Combine(sDown, "c.dat")))
+        File.WriteAllText(Path.Combine(sDown, "c 50%41.dat"), "old")
+        Assert.True(ftp.GetFile(sDown, "c 50%41.dat"))
+        Assert.Equal("content of c 50%41.dat", File.ReadAllText(Path.Combine(sDown, "c 50%41.dat")))
         Dim oFetched As New List(Of String)
         Assert.True(ftp.GetFile(sDown, "*.txt", oFetched))
         Assert.Equal(2, oFetched.Count)
-        Assert.Equal("content of a.txt", File.ReadAllText(Path.Combine(sDown, "a.txt")))
+        Assert.Equal("content of b#1.txt", File.ReadAllText(Path.Combine(sDown, "b#1.txt")))
 
         Assert.True(ftp.ChDir(sMode))
-        Assert.True(ftp.ReNameFile("c.dat", "c.txt"))
+        Assert.True(ftp.ReNameFile("c 50%41.dat", "c.txt"))
         Dim sRenamed As String = NewFolder()
         oFetched.Clear()
         Assert.True(ftp.GetRenameFile(sRenamed, "*.txt", oFetched))
         Assert.Equal(3, oFetched.Count)
-        Assert.Equal("content of c.dat", File.ReadAllText(Path.Combine(sRenamed, "c.txt")))
-        Assert.Equal({"a.OK", "b.OK", "c.OK"}, Directory.GetFiles(Path.Combine(mServer.Root, sMode)).Select(Function(s) Path.GetFileName(s)).OrderBy(Function(s) s).ToArray())
+        Assert.Equal("content of c 50%41.dat", File.ReadAllText(Path.Combine(sRenamed, "c.txt")))
+        Assert.Equal({"a.OK", "b#1.OK", "c.OK"}, Directory.GetFiles(Path.Combine(mServer.Root, sMode)).Select(Function(s) Path.GetFileName(s)).OrderBy(Function(s) s).ToArray())
         ftp.Close()
     End Sub
 
