@@ -347,7 +347,7 @@ LOCAL_ERR:
                 If mCnt Is Nothing Then Return ""
                 Dim rs As New ADODB.Recordset
                 SQL = "Select *  from xxCODE "
-                If mType = DBType.Postgres Then
+                If mType = DBType.Postgres OrElse mType = DBType.SQLite Then
                     SQL = SQL & " WHERE upper(CodeType) = " & QuotStr(psCodeType.ToUpper)
                     SQL = SQL & "   AND upper(Dscp) = " & QuotStr(psDscp.ToUpper)
                 Else
@@ -377,8 +377,8 @@ LOCAL_ERR:
                 Dim sSQL As String
                 sSQL = "select rno from xxcode "
                 If mType = DBType.Postgres Then
-                    sSQL = sSQL & " where upper(codetype) = " & QuotStr(psCodeType)
-                    sSQL = sSQL & "      and upper(code) = " & QuotStr(psCode)
+                    sSQL = sSQL & " where upper(codetype) = " & QuotStr(psCodeType.ToUpper)
+                    sSQL = sSQL & "      and upper(code) = " & QuotStr(psCode.ToUpper)
                 Else
                     sSQL = sSQL & " where codetype = " & QuotStr(psCodeType)
                     sSQL = sSQL & "      and code = " & QuotStr(psCode)
@@ -766,7 +766,11 @@ LOCAL_ERR:
     End Function
     Public Function Truncate(ByVal psTableName As String) As Boolean
         Try
-            Call mCnt.Execute("truncate " & psTableName)
+            If mType = DBType.Access OrElse mType = DBType.SQLite Then
+                Call mCnt.Execute("delete from " & psTableName)
+            Else
+                Call mCnt.Execute("truncate table " & psTableName)
+            End If
         Catch e As Exception
             Return False
         End Try

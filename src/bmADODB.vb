@@ -133,7 +133,7 @@ L1:
         End If
         Dim vErrMsg As String = ""
         Select Case gDBDscp
-            Case "ACCESS"
+            Case "ACCESS", "SQLITE"
                 If getNoMDB(psNoCode, psNoBy, piNoNext, psNoStr, pCnt) = False Then
                     vErrMsg = _T("編號程序錯誤") & "-NoCode:" & psNoCode & "/NoBy:" & psNoBy
                     WriteAPLog(My.Application.Info.AssemblyName, "getNo_MDB", vErrMsg)
@@ -577,7 +577,7 @@ L1:
                 gQuotDateChar = "'"
                 gGetNEWRNO = " SELECT last_insert_rowid() AS NewRNo "
                 gDBDscp = "SQLITE"
-            Case "SQLOLEDB"
+            Case "SQLOLEDB", "SQLOLED"
                 gGetDate = "getDate()"
                 gWildCard = "%"
                 gQuotDateChar = "'"

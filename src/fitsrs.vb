@@ -430,8 +430,10 @@ Public Class FitsRS : Implements IRecordSetBase
             Loop
         Catch ex As Exception
             ErrorProc("FitsRS.WriteToFile")
+            If lsw Is Nothing = False Then lsw.Close()
+            Return False
         End Try
-        ' The writer is closed after both a normal finish and a caught error.
+        ' The writer is closed after both a normal finish and a caught error, which gives False.
         If lsw Is Nothing = False Then lsw.Close()
         Return True
     End Function

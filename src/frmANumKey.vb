@@ -149,6 +149,7 @@ L1:
         Dim rtn
         rtn = False
         msDefault = psDefault
+        mbInputOK = False
         lblMsg.Text = ""
         txtKey.Text = psDefault
         txtKey.Focus()
@@ -171,6 +172,7 @@ L1:
         Dim rtn
         rtn = False
         msDefault = psDefault
+        mbInputOK = False
         lblMsg.Text = psLabel
         txtKey.Text = psDefault
         ' initForm cleared the title, so the label is shown both in the title bar and in lblMsg.
@@ -198,6 +200,7 @@ L1:
         ' The box always starts empty here. psDefault is only stored in msDefault.
         txtKey.Text = ""
         msDefault = psDefault
+        mbInputOK = False
         ' The mask stays set on this instance until ShowInput or ShowInput2 clears it.
         txtKey.PasswordChar = "*"
         Me.ShowDialog()

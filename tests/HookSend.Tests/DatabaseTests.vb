@@ -52,6 +52,9 @@ Public Class DatabaseTests
         cn.Execute("insert into Item (Code) values ('Y')")
         cn.CommitTrans()
         Assert.Equal("Y", cn.Execute("select Code from Item")(0))
+        ' Jet's #date# literal compares with a date that Jet's now() stamped.
+        cn.Execute("insert into Item (Code, Made) values ('N', " & cn.GetDateString & ")")
+        Assert.Equal("1", cn.Execute("select count(*) from Item where Made >= " & cn.QuotDate(Today) & " and Made < " & cn.QuotDate(Today.AddDays(1)))(0))
     End Sub
 
     <Fact>
@@ -104,6 +107,7 @@ Public Class DatabaseTests
         Assert.True(rs.WriteToCSV(sCsv, "Item"))
         Assert.Equal({"TABLECSV_Item", "Code,Qty,Made", "'A',1,'2026/01/05'", "'B',0,NULL"}, File.ReadAllLines(sCsv))
         Assert.Equal("", rs.WriteToLine())
+        Assert.False(cn.Execute("select Code from Item").WriteToFile(Path.Combine(NewFolder(), "none", "item.csv")))
 
         File.AppendAllText(sFile, "'C',5" & vbCrLf)
         cn.Execute("create table Item2 (Code varchar(10), Qty integer, Price double, Made datetime)")
@@ -155,6 +159,15 @@ Public Class DatabaseTests
         Assert.False(cn.GetCode("PAY", "C9"))
         Assert.Equal("", cn.CodeDscp("PAY", "C9"))
         Assert.Equal("", cn("PAY", "C9"))
+
+        ' SQLite and Postgres compare text with regard to case: both sides are upper-cased.
+        Dim sq As New FitsConnection("Driver=SQLite3 ODBC Driver;Database=" & Path.Combine(NewFolder(), "code.db"))
+        sq.Execute("create table xxCODE (RNo integer primary key autoincrement, CodeType varchar(20), Code varchar(20), Dscp varchar(50), ProgCode varchar(20), Remark varchar(255), FileDate datetime)")
+        sq.Execute("insert into xxCODE (CodeType, Code, Dscp) values ('COLOR', 'B', 'Blue')")
+        Assert.Equal("B", sq.Code("COLOR", "Blue"))
+        Dim pg As New FitsConnection(sq.Connection, "Driver={PostgreSQL Unicode};Server=dbserver")
+        pg.CodeDscp("color", "b") = "Navy"
+        Assert.Equal("1|Navy", sq.Execute("select count(*), max(Dscp) from xxCODE").WriteToLine(False, "|"))
     End Sub
 
     <Fact>
@@ -204,7 +217,8 @@ Public Class DatabaseTests
         Assert.True(cn.DelByKey("Item", "Code", "A"))
         Assert.True(cn.Execute("select * from Item").EOF)
         Assert.False(cn.DelByKey("NoSuchTable", "Code", "A"))
-        ' Jet, like SQLite, has no TRUNCATE statement: Truncate takes its error path.
-        Assert.False(cn.Truncate("Item"))
+        cn.Execute("insert into Item (Code) values ('C')")
+        Assert.True(cn.Truncate("Item"))
+        Assert.True(cn.Execute("select * from Item").EOF)
     End Sub
 End Class

@@ -18,10 +18,16 @@ Public Class DialogTests
     <Fact>
     Public Sub KeypadTypesBacksClearsAndConfirmsOrCancels()
         Dim sText As String = ""
+        Dim iShown As Integer
         Dim oKeypad As New frmANumKey
-        WhenShown(oKeypad, Sub() Press(oKeypad, "cmdNum1", "cmdNum2", "cmdKeyA", "cmdBack", "cmdKey4", "cmdNum3", "cmdOK"))
+        WhenShown(oKeypad, Sub()
+                               iShown += 1
+                               If iShown = 1 Then Press(oKeypad, "cmdNum1", "cmdNum2", "cmdKeyA", "cmdBack", "cmdKey4", "cmdNum3", "cmdOK") Else oKeypad.Close()
+                           End Sub)
         Assert.True(oKeypad.ShowInput(sText, "9"))
         Assert.Equal("912-3", sText)
+        ' Shown again and closed by its close box, the keypad confirmed before gives False.
+        Assert.False(oKeypad.ShowInput(sText))
 
         oKeypad = New frmANumKey
         WhenShown(oKeypad, Sub() Press(oKeypad, "cmdNum9", "cmdClear", "cmdNum5", "cmdKeyZ", "cmdExit"))

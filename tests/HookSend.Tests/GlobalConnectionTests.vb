@@ -39,6 +39,9 @@ Public Class GlobalConnectionTests
         SetDBType("Provider=SQLOLEDB;Data Source=dbserver")
         Assert.Equal("MS_SQL", gDBDscp)
         Assert.Equal("getDate()", gGetDate)
+        gCnt = New ADODB.Connection With {.ConnectionString = "Provider=SQLOLEDB;Data Source=dbserver"}
+        SetDBType()
+        Assert.Equal("MS_SQL", gDBDscp)
     End Sub
 
     <Fact>
@@ -87,6 +90,14 @@ Public Class GlobalConnectionTests
         Assert.False(DeleteByKey("Item", "Code", "A"))
         ' The size query reads SQL Server's sysfiles, which no database here has.
         Assert.False(CheckDBSizeMB())
+
+        Dim sq As FitsConnection = DatabaseTests.NewLibraryDb("Driver=SQLite3 ODBC Driver;Database=" & Path.Combine(NewFolder(), "no.db"))
+        Assert.True(ConnectADO(sq.ConnectionString, gCnt))
+        SetDBType(sq.ConnectionString)
+        For i As Integer = 1 To 2
+            Assert.True(GetNextXXNo("SO", "A", iNo, sNo))
+            Assert.Equal(i & "|A-00" & i, iNo & "|" & sNo)
+        Next
     End Sub
 
     <Fact>
