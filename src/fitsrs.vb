@@ -430,11 +430,11 @@ Public Class FitsRS : Implements IRecordSetBase
             Loop
         Catch ex As Exception
             ErrorProc("FitsRS.WriteToFile")
-            If lsw Is Nothing = False Then lsw.Close()
             Return False
+        Finally
+            ' The writer is closed after both a normal finish and a caught error, which gives False.
+            If lsw Is Nothing = False Then lsw.Close()
         End Try
-        ' The writer is closed after both a normal finish and a caught error, which gives False.
-        If lsw Is Nothing = False Then lsw.Close()
         Return True
     End Function
 End Class
