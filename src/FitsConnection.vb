@@ -34,6 +34,7 @@ Public Class FitsConnection
         If psConnectionString <> "" Then
             msCntStr = psConnectionString
         End If
+        Call Close()
         mCnt = New ADODB.Connection
         mCnt.ConnectionString = msCntStr
         mCnt.CursorLocation = ADODB.CursorLocationEnum.adUseClient
@@ -186,6 +187,7 @@ Public Class FitsConnection
     Public Function QuotDate(ByVal psDate As String) As String
         Dim sDate As String = psDate.Trim
         If IsDate(sDate) = False Then Return "null"
+        If mType = DBType.Oracle Then Return msQuotChar & "('" & Format(CVDate(sDate), "yyyy/MM/dd HH:mm:ss") & "', 'YYYY/MM/DD HH24:MI:SS')"
         Return msQuotChar & sDate & msQuotChar
     End Function
     Public Function ExecuteSet(Optional ByVal psSQL As String = "") As FitsRS
@@ -484,6 +486,7 @@ LOCAL_ERR:
                 WriteLog(psSQL)
                 Return False
             End Try
+            If rs Is Nothing Then Return False
             Return rs.WriteToFile(psFileName, pEncoding)
 
         End Function
@@ -528,7 +531,7 @@ LOCAL_ERR:
 l_MsgStart1:
                 pvRecCount = pvRecCount + 1
                 sLine = oStream.ReadLine
-                oText = Split(sLine, ",")
+                oText = SplitQuoted(sLine)
 
                 For oCell = 0 To UBound(oText)
                     If Len(oText(oCell)) < 1 Then
@@ -686,6 +689,7 @@ LOCAL_ERR:
         Else
             psNoStr = psNoBy & Format(piNoNext, "-000")
         End If
+        rs.Close()
         Return True
     End Function
     Private Function getNoNext(ByVal psNoCode As String,

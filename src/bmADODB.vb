@@ -87,6 +87,7 @@ L1:
             rs = gCnt.Execute(vSQL)
         Catch ex As Exception
             WriteErr(ex, "ADODB.ChkRight")
+            Return False
         End Try
         If rs.EOF Then Return False
         vRFlag = rs.Fields("RFlag").Value & ""
@@ -116,6 +117,7 @@ L1:
 
         Catch ex As Exception
             WriteErr(ex, "ADODB.getCodeDscp")
+            Return False
         End Try
 
         If rs.EOF Then Return False
@@ -283,6 +285,7 @@ L1:
 
         Catch ex As Exception
             WriteErr(ex, "bmADODB.GetParamValue")
+            Return False
         End Try
 
         If rs.EOF Then
@@ -481,6 +484,8 @@ L1:
             Loop
         Catch ex As Exception
             WriteErr(ex, "WriteToText", _T("寫入檔案錯誤") & ":" & psFile)
+            vSW.Close()
+            Return False
         End Try
         vSW.Close()
         Return True
@@ -539,6 +544,8 @@ L1:
             vSW.Close()
         Catch ex As Exception
             WriteErr(ex, "WriteToCSV", _T("寫入檔案錯誤") & ":" & psFileName)
+            vSW.Close()
+            Return False
         End Try
         Return True
     End Function
@@ -719,7 +726,7 @@ L1:
 
             WriteLog("APID:" & gAPID & ":" & HidePassword(gCntStr))
             If ConnectADO(gDS, gCnt) = False Then
-                MsgBox(_T("連線失敗!") & vbCrLf & gDS)
+                MsgBox(_T("連線失敗!") & vbCrLf & HidePassword(gDS))
                 End
             End If
             SetDBType(gCntStr)
@@ -755,7 +762,7 @@ L1:
             gCntStr = gDS
             WriteLog("APID:" & gAPID & ", CntStr=>" & HidePassword(gCntStr))
             If ConnectADO(gCntStr, gCnt) = False Then
-                vMsg = _T("連線失敗!") & vbCrLf & gDS & vbCrLf
+                vMsg = _T("連線失敗!") & vbCrLf & HidePassword(gDS) & vbCrLf
                 MsgBox(vMsg)
                 End
             Else
@@ -777,7 +784,7 @@ L1:
         End If
 
         If ConnectADO(gDS, gCnt) = False Then
-            MsgBox(_T("連線失敗!") & vbCrLf & gDS & vbCrLf & _T("請檢查GCNT設定:") & gINIFile)
+            MsgBox(_T("連線失敗!") & vbCrLf & HidePassword(gDS) & vbCrLf & _T("請檢查GCNT設定:") & gINIFile)
             InitINIgCNT = False
         Else
             SetDBType(gDS)
@@ -1070,7 +1077,7 @@ L1:
             Do Until vReader.EndOfStream
                 pvRecCount = pvRecCount + 1
                 vLine = vReader.ReadLine
-                vFldValueArray = Split(vLine, ",")
+                vFldValueArray = SplitQuoted(vLine)
                 If UBound(vFldValueArray) <> UBound(vFldNameArray) Then
                     vMsg = _T("行號:") & CStr(pvRecCount) & _T("欄位數不符,") & vLine
                     WriteLog(vMsg)

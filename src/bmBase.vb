@@ -96,6 +96,11 @@ Public Module bmBase
         Return sText
     End Function
 
+    ''' <summary>The values of a line of text, split at the commas that stand outside single-quoted text.</summary>
+    Public Function SplitQuoted(ByVal psLine As String) As String()
+        Return System.Text.RegularExpressions.Regex.Split(psLine, ",(?=(?:[^']*'[^']*')*[^']*$)")
+    End Function
+
     Public Function GetFileNameNoExt(ByVal psFileName As String) As String
         Return System.IO.Path.GetFileNameWithoutExtension(psFileName.Replace("\", "/"))
     End Function

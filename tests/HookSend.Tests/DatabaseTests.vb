@@ -35,6 +35,8 @@ Public Class DatabaseTests
         Dim sq As New FitsConnection("Driver=SQLite3 ODBC Driver;Database=" & Path.Combine(NewFolder(), "a.db"))
         Assert.Equal(DBType.SQLite, sq.Dscp)
         Assert.Equal("'2026/02/10'", sq.QuotDate("2026/02/10"))
+        Dim ora As New FitsConnection(sq.Connection, "Provider=MSDAORA;Data Source=orcl")
+        Assert.Equal("TO_DATE('2026/02/10 00:00:00', 'YYYY/MM/DD HH24:MI:SS')", ora.QuotDate(#2/10/2026#))
 
         Dim sCntStr As String = cn.ConnectionString
         cn.Close()
@@ -108,17 +110,21 @@ Public Class DatabaseTests
         Assert.Equal({"TABLECSV_Item", "Code,Qty,Made", "'A',1,'2026/01/05'", "'B',0,NULL"}, File.ReadAllLines(sCsv))
         Assert.Equal("", rs.WriteToLine())
         Assert.False(cn.Execute("select Code from Item").WriteToFile(Path.Combine(NewFolder(), "none", "item.csv")))
+        Assert.False(New FitsConnection("Provider=SQLOLEDB;Data Source=dbserver").WriteText("select * from Item", sFile))
 
-        File.AppendAllText(sFile, "'C',5" & vbCrLf)
+        File.AppendAllText(sFile, "'C',5" & vbCrLf & "'D,E',6,1.5,NULL" & vbCrLf)
         cn.Execute("create table Item2 (Code varchar(10), Qty integer, Price double, Made datetime)")
         Dim iRecords, iErrors As Integer
         Assert.True(cn.LoadText(sFile, "Item2", iRecords, iErrors))
-        Assert.Equal(3, iRecords)
+        Assert.Equal(4, iRecords)
         Assert.Equal(1, iErrors)
         Dim rsBack As FitsRS = cn.Execute("select Code, Qty, Price, Made from Item2 order by Code")
         Assert.Equal("A|1|2|2026/01/05", rsBack.WriteToLine(False, "|"))
         rsBack.MoveNext()
         Assert.Equal("B|0|3.25|NULL", rsBack.WriteToLine(False, "|"))
+        rsBack.MoveNext()
+        ' A quoted text value keeps its comma.
+        Assert.Equal("D,E|6|1.5|NULL", rsBack.WriteToLine(False, "|"))
         Assert.False(rsBack.MoveNext())
         Assert.False(cn.LoadText(Path.Combine(NewFolder(), "none.csv"), "Item2", iRecords, iErrors))
     End Sub

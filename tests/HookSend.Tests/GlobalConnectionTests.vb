@@ -7,6 +7,27 @@ Public Class GlobalConnectionTests
         Return cn
     End Function
 
+    ''' <summary>The text of the message box that pAction shows, which is then closed; Mono's message box keeps it in UIAMessage.</summary>
+    Private Shared Function MessageShownBy(ByVal pAction As Action) As String
+        Dim sText As String = Nothing
+        Dim oTimer As New Timer With {.Interval = 100}
+        AddHandler oTimer.Tick, Sub()
+                                    For Each oForm As Form In Application.OpenForms
+                                        Dim oMessage = oForm.GetType().GetProperty("UIAMessage", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+                                        If oMessage IsNot Nothing Then
+                                            sText = CStr(oMessage.GetValue(oForm))
+                                            oTimer.Stop()
+                                            oForm.Close()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        oTimer.Start()
+        pAction()
+        oTimer.Dispose()
+        Return sText
+    End Function
+
     <Fact>
     Public Sub ConnectOpensFromStringsSettingsAndTheIniFile()
         Dim cnt As ADODB.Connection = Nothing
@@ -33,6 +54,11 @@ Public Class GlobalConnectionTests
             File.WriteAllText(gINIFile, "[PARAM]" & vbCrLf & "GCNT=" & sSQLite & vbCrLf)
             Assert.True(InitINIgCNT())
             Assert.Equal("SQLITE", gDBDscp)
+            ' A connection that fails is shown without its password.
+            File.WriteAllText(gINIFile, "[PARAM]" & vbCrLf & "GCNT=Provider=SQLOLEDB;Data Source=dbserver;User ID=sa;Password=pw1;" & vbCrLf)
+            Dim sShown As String = MessageShownBy(Sub() Assert.False(InitINIgCNT()))
+            Assert.Contains("Password=****;", sShown)
+            Assert.DoesNotContain("pw1", sShown)
         Finally
             gINIFile = sOldIni
         End Try
@@ -90,6 +116,10 @@ Public Class GlobalConnectionTests
         Assert.False(DeleteByKey("Item", "Code", "A"))
         ' The size query reads SQL Server's sysfiles, which no database here has.
         Assert.False(CheckDBSizeMB())
+        ' On a lost connection the lookups fail instead of reading a record set that is not there.
+        gCnt.Close()
+        Assert.False(GetParamValue("Mode", sValue))
+        Assert.False(GetCodeDscp("PAY", "C1", sDscp))
 
         Dim sq As FitsConnection = DatabaseTests.NewLibraryDb("Driver=SQLite3 ODBC Driver;Database=" & Path.Combine(NewFolder(), "no.db"))
         Assert.True(ConnectADO(sq.ConnectionString, gCnt))
@@ -139,6 +169,8 @@ Public Class GlobalConnectionTests
         Dim sStored As String = menu.Execute("select UserPwd from ID_User")(0)
         Assert.NotEqual("newpw", sStored)
         Assert.Equal("newpw", Encrypt(sStored, "ID_KIT"))
+        gCnt.Close()
+        Assert.False(ChkRight("G1", "AP101"))
     End Sub
 
     <Fact>
@@ -167,6 +199,12 @@ Public Class GlobalConnectionTests
         Dim sCsv As String = Path.Combine(sDir, "item.csv")
         Assert.True(WriteToCSV(sCsv, "Item", gCnt.Execute("select * from Item order by Code")))
         Assert.Equal("TABLECSV_Item|Code,Qty,Price,Made", String.Join("|", File.ReadAllLines(sCsv).Take(2)))
+        ' A value that can't be written as text fails the export and leaves the file free.
+        cn.Execute("create table Pic (Code varchar(10), Photo blob)")
+        cn.Execute("insert into Pic values ('P1', x'0102')")
+        Dim sPic As String = Path.Combine(sDir, "pic.csv")
+        Assert.False(WriteToCSV(sPic, "Pic", gCnt.Execute("select * from Pic")))
+        File.AppendAllText(sPic, "")
         Assert.True(LoadTextToDB_ToBeDeleted(sCsv, True, gCnt))
         Dim rs As FitsRS = cn.Execute("select Code, Qty, Price, Made from Item order by Code")
         Assert.Equal("A|1|2|2026/01/05 08:00:00", rs.WriteToLine(False, "|"))
@@ -177,12 +215,13 @@ Public Class GlobalConnectionTests
         Dim sSaved As String = Path.Combine(sDir, "saved.csv")
         Assert.True(SaveRST2CSV(gCnt.Execute("select * from Item order by Code"), sSaved))
         Assert.Equal({"Code,Qty,Price,Made", "'A',1,2,'2026/01/05 08:00:00'"}, File.ReadAllLines(sSaved).Take(2).ToArray())
-        File.AppendAllText(sSaved, "'C',5" & vbCrLf)
+        File.AppendAllText(sSaved, "'C',5" & vbCrLf & "'D,E',6,1.5,NULL" & vbCrLf)
         cn.Execute("create table Item2 (Code varchar(10), Qty integer, Price double, Made datetime)")
         Dim iRecords, iErrors As Integer
         Assert.True(LoadText2DB(sSaved, "Item2", gCnt, iRecords, iErrors))
-        Assert.Equal(3, iRecords)
+        Assert.Equal(4, iRecords)
         Assert.Equal(1, iErrors)
         Assert.Equal("A|1|2|2026/01/05 08:00:00", cn.Execute("select Code, Qty, Price, Made from Item2 order by Code").WriteToLine(False, "|"))
+        Assert.Equal("6|1.5", cn.Execute("select Qty, Price from Item2 where Code = 'D,E'").WriteToLine(False, "|"))
     End Sub
 End Class
