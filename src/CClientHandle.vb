@@ -13,6 +13,8 @@ Public Class CClientHandle
     Private mDataPath As String = ""
     Private mLogFile As String = ""
     Private mErrFile As String = ""
+    ' Files whose line the database refused, with the time each was written then; tried again once changed or on resuming.
+    Private mRefused As New Dictionary(Of String, Date)
     Public Event Notify(ByVal psMessage As String)
     Private disposedValue As Boolean
     Public Sub New()
@@ -69,6 +71,7 @@ ErrorHandler:
                 If bStop <> Me.StopJob Then
                     RaiseEvent Notify("Start")
                     bStop = Me.StopJob
+                    mRefused.Clear()
                 End If
 
                 sDBFile = GetDBFile()
@@ -77,12 +80,25 @@ ErrorHandler:
                 Dim cConn As New FitsConnection(sConnectString)
                 If Not cConn.IsOpen Then Continue While
 
-                Dim sFiles() As String = System.IO.Directory.GetFiles(mDataPath)
+                Dim sFiles() As String = {}
+                Try
+                    sFiles = System.IO.Directory.GetFiles(mDataPath)
+                Catch ex As IOException
+                    ' No data folder, as when it could not be made: nothing to read on this pass.
+                End Try
                 For Each sFile As String In sFiles
+                    Dim dRefused As Date
+                    If mRefused.TryGetValue(sFile, dRefused) AndAlso dRefused = File.GetLastWriteTime(sFile) Then Continue For
 
-                    Dim stream As StreamReader = New StreamReader(sFile, Encoding.Default)
-                    Dim sValues As String = stream.ReadLine
-                    stream.Close()
+                    Dim sValues As String
+                    Try
+                        Dim stream As StreamReader = New StreamReader(sFile, Encoding.Default)
+                        sValues = stream.ReadLine
+                        stream.Close()
+                    Catch ex As IOException
+                        ' Still held by the program that writes it: read on a later pass.
+                        Continue For
+                    End Try
 
                     If sValues = "" Then
                         Continue For
@@ -102,6 +118,7 @@ ErrorHandler:
                         bmBase.DoEvents()
                     Catch ex As Exception
                         bmBase.WriteLog("寫入資料庫錯誤:" & ex.Message, mErrFile)
+                        mRefused(sFile) = File.GetLastWriteTime(sFile)
                     End Try
                 Next
 

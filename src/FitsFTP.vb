@@ -65,6 +65,8 @@ Public Class FitsFTP
     ''' connection.
     ''' </summary>
     Dim mhConnection As Integer
+    ''' <summary>The WinINet session that Open starts and Close ends.</summary>
+    Dim mhSession As Integer
     ''' <summary>
     ''' Guards local paths built from names the server returns.
     ''' </summary>
@@ -83,6 +85,7 @@ Public Class FitsFTP
         Open = False
 
         liRet = bmFitsFTP.InternetOpen("WININET", 1, vbNullString, vbNullString, 0)
+        mhSession = liRet
 
         If liRet = 0 Then
             ErrorMesssage = _T("無法開啟連線")
@@ -130,6 +133,9 @@ ErrHand:
         On Error Resume Next
         If mhConnection <> 0 Then
             bmFitsFTP.InternetCloseHandle(mhConnection)
+        End If
+        If mhSession <> 0 Then
+            bmFitsFTP.InternetCloseHandle(mhSession)
         End If
     End Sub
     Public Function ChDir(ByVal psDir As String) As Boolean

@@ -650,6 +650,7 @@ Public Class FitsGrid
                     _Grid(liRow, liCol) = laGrid(liRow, liCol)
                 Next
             Next
+            laGrid.Dispose()
             Return True
         Catch ex As Exception
             WriteErr(ex, "FitsGrid.LoadExcel")
@@ -1160,6 +1161,7 @@ Public Class FitsGrid
             Return mMutliSelectMode
         End Get
         Set(ByVal value As Boolean)
+            If value = mMutliSelectMode Then Return
             ' Switching the mode either way drops every tracked row. The loop at the end repaints
             ' all data rows with the grid's own BackColor, which also erases row or column colours
             ' set earlier through the SetRowBackColor and SetColBackColor calls.

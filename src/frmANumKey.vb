@@ -14,7 +14,7 @@ Public Class frmANumKey
         '----- 用來解決桌面的鍵盤跟程式內的變換鍵盤的问題
         On Error GoTo L1
 
-        Dim strBuf As String = "", lngLayout As Integer
+        Dim strBuf As String = Space(KL_NAMELENGTH), lngLayout As Integer
 
         lngLayout = GetKeyboardLayout(0)
         GetKeyboardLayoutName(strBuf)
@@ -151,6 +151,7 @@ L1:
         msDefault = psDefault
         mbInputOK = False
         lblMsg.Text = ""
+        Me.Text = ""
         txtKey.Text = psDefault
         txtKey.Focus()
         txtKey.SelectionStart = Len(txtKey.Text)
@@ -201,6 +202,8 @@ L1:
         txtKey.Text = ""
         msDefault = psDefault
         mbInputOK = False
+        lblMsg.Text = ""
+        Me.Text = ""
         ' The mask stays set on this instance until ShowInput or ShowInput2 clears it.
         txtKey.PasswordChar = "*"
         Me.ShowDialog()
