@@ -484,10 +484,10 @@ L1:
             Loop
         Catch ex As Exception
             WriteErr(ex, "WriteToText", _T("寫入檔案錯誤") & ":" & psFile)
-            vSW.Close()
             Return False
+        Finally
+            vSW.Close()
         End Try
-        vSW.Close()
         Return True
     End Function
     Public Function WriteToCSV(ByVal psFileName As String _
@@ -541,11 +541,11 @@ L1:
                 vSW.Flush()
                 pRst.MoveNext()
             Loop
-            vSW.Close()
         Catch ex As Exception
             WriteErr(ex, "WriteToCSV", _T("寫入檔案錯誤") & ":" & psFileName)
-            vSW.Close()
             Return False
+        Finally
+            vSW.Close()
         End Try
         Return True
     End Function
