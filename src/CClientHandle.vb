@@ -80,49 +80,52 @@ ErrorHandler:
                 Dim cConn As New FitsConnection(sConnectString)
                 If Not cConn.IsOpen Then Continue While
 
-                Dim sFiles() As String = {}
                 Try
-                    sFiles = System.IO.Directory.GetFiles(mDataPath)
-                Catch ex As IOException
-                    ' No data folder, as when it could not be made: nothing to read on this pass.
-                End Try
-                For Each sFile As String In sFiles
-                    Dim dRefused As Date
-                    If mRefused.TryGetValue(sFile, dRefused) AndAlso dRefused = File.GetLastWriteTime(sFile) Then Continue For
-
-                    Dim sValues As String
+                    Dim sFiles() As String = {}
                     Try
-                        Dim stream As StreamReader = New StreamReader(sFile, Encoding.Default)
-                        sValues = stream.ReadLine
-                        stream.Close()
+                        sFiles = System.IO.Directory.GetFiles(mDataPath)
                     Catch ex As IOException
-                        ' Still held by the program that writes it: read on a later pass.
-                        Continue For
+                        ' No data folder, as when it could not be made: nothing to read on this pass.
                     End Try
+                    For Each sFile As String In sFiles
+                        Dim dRefused As Date
+                        If mRefused.TryGetValue(sFile, dRefused) AndAlso dRefused = File.GetLastWriteTime(sFile) Then Continue For
 
-                    If sValues = "" Then
-                        Continue For
-                    End If
+                        Dim sValues As String
+                        Try
+                            Dim stream As StreamReader = New StreamReader(sFile, Encoding.Default)
+                            sValues = stream.ReadLine
+                            stream.Close()
+                        Catch ex As IOException
+                            ' Still held by the program that writes it: read on a later pass.
+                            Continue For
+                        End Try
 
-                    Dim sSQL As String = "insert into TxnData ( OPDate, TradeDate, TradeTime,MerchantID, StoreID, POSID, TradeType," _
-                                       & "TxnNo, RTxnNo, TradeNo, RefundTradeNo,TradeAmt, DebitAmt, RedeemAmt, PaymentType,AvailableAmt, " _
-                                       & "RedeemName, IsRep ,FileDate ) values (" _
-                                       & sValues & "," & cConn.GetDateString & ")"
-                    bmBase.WriteLog(sSQL, mLogFile)
-                    Try
-                        cConn.Execute(sSQL)
-                        bmBase.WriteLog(sFile, mLogFile)
-                        System.IO.File.Delete(sFile)
+                        If sValues = "" Then
+                            Continue For
+                        End If
 
-                        RaiseEvent Notify("AddRecord")
-                        bmBase.DoEvents()
-                    Catch ex As Exception
-                        bmBase.WriteLog("寫入資料庫錯誤:" & ex.Message, mErrFile)
-                        mRefused(sFile) = File.GetLastWriteTime(sFile)
-                    End Try
-                Next
+                        Dim sSQL As String = "insert into TxnData ( OPDate, TradeDate, TradeTime,MerchantID, StoreID, POSID, TradeType," _
+                                           & "TxnNo, RTxnNo, TradeNo, RefundTradeNo,TradeAmt, DebitAmt, RedeemAmt, PaymentType,AvailableAmt, " _
+                                           & "RedeemName, IsRep ,FileDate ) values (" _
+                                           & sValues & "," & cConn.GetDateString & ")"
+                        bmBase.WriteLog(sSQL, mLogFile)
+                        Try
+                            cConn.Execute(sSQL)
+                            bmBase.WriteLog(sFile, mLogFile)
+                            System.IO.File.Delete(sFile)
 
-                cConn.Close()
+                            RaiseEvent Notify("AddRecord")
+                            bmBase.DoEvents()
+                        Catch ex As Exception
+                            bmBase.WriteLog("寫入資料庫錯誤:" & ex.Message, mErrFile)
+                            mRefused(sFile) = File.GetLastWriteTime(sFile)
+                        End Try
+                    Next
+                Finally
+                    ' A listing or reading error still closes the database before it leaves RunHandle.
+                    cConn.Close()
+                End Try
             End If
         End While
 

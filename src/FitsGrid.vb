@@ -553,7 +553,7 @@ Public Class FitsGrid
         If Not pbColName Then
             For liCol As Integer = 0 To pRS.FieldCount - 1
                 If liCol <= LastCol Then
-                    Dim lsColName As String = pRS(liCol)
+                    Dim lsColName As String = pRS.FieldName(liCol)
                     ColumnName(liCol) = lsColName
                 End If
             Next
@@ -564,7 +564,7 @@ Public Class FitsGrid
             For liCol As Integer = 0 To pRS.FieldCount - 1
                 Dim liColIndex As Integer = liCol
                 If pbColName Then
-                    Dim lsColName As String = pRS(liCol)
+                    Dim lsColName As String = pRS.FieldName(liCol)
                     liColIndex = Me.ColumnIndex(lsColName)
                 End If
                 If liColIndex < 0 Then Continue For
@@ -993,7 +993,7 @@ Public Class FitsGrid
             FixedCols = 0
             FixedRows = 1
             For i As Integer = 0 To pRS.FieldCount - 1
-                ColumnName(i) = pRS(i)
+                ColumnName(i) = pRS.FieldName(i)
             Next
             While Not pRS.EOF
                 AddRow("")

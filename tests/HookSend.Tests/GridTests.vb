@@ -99,6 +99,8 @@ Public Class GridTests
         Assert.Equal("Code|Qty|Price|Made", grid.ColNames)
         Assert.Equal("A|1|2.5|", String.Join("|", {grid.Item(1, 0), grid.Item(1, 1), grid.Item(1, 2)}) & "|")
 
+        grid.LoadRecordSet(CType(cn.Execute("select Qty, Code from Item order by Code"), IRecordSetBase))
+        Assert.Equal("Qty|Code|Price|Made 1|A", grid.ColNames & " " & grid.Item(1, 0) & "|" & grid.Item(1, 1))
         grid.ColNames = "price|code"
         grid.LoadRecordSet(CType(cn.Execute("select Code, Made, Price from Item order by Code"), IRecordSetBase), True)
         Assert.Equal("2.5|A", grid.Item(1, 0) & "|" & grid.Item(1, 1))
