@@ -190,6 +190,9 @@ L1:
         Try
             rs.Update()
         Catch ex As Exception
+            ' The edit is dropped and the recordset closed, so the number row is not left locked.
+            rs.CancelUpdate()
+            rs.Close()
             Return False
         End Try
 

@@ -206,6 +206,11 @@ Public Class Recordset
         mEdit = Nothing : mChanged.Clear() : mAdding = False
     End Sub
 
+    Public Sub CancelUpdate()
+        CheckOpen()
+        mEdit = Nothing : mChanged.Clear() : mAdding = False
+    End Sub
+
     Public Sub Close()
         CheckOpen()
         mOpen = False
