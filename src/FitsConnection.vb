@@ -682,6 +682,9 @@ LOCAL_ERR:
         Try
             rs.Update()
         Catch e As Exception
+            ' The edit is dropped and the recordset closed, so the number row is not left locked.
+            rs.CancelUpdate()
+            rs.Close()
             Return False
         End Try
         If piNoNext > 999 Then
