@@ -889,7 +889,7 @@ L1:
         WriteLog(HidePassword(cnt.ConnectionString))
         If rs.EOF Then
             psRetMsg = "ErrorNoUserRec:" & gUserID
-            GoTo L0
+            Return False
         End If
         gUserPwd = rs.Fields("UserPwd").Value & ""
 
@@ -926,13 +926,13 @@ L1:
 
         If rs.EOF Then
             psRetMsg = "ErrorNoRightRec:" & gGrpID & "-" & vProgID
-            GoTo L0
+            Return False
         End If
 
         vRight.RFlag = rs.Fields("RFlag").Value & ""
         If vRight.RFlag = "N" Then
             psRetMsg = "ErrorNoRunRight"
-            GoTo L0
+            Return False
         End If
         vRight.AFlag = rs.Fields("AFlag").Value & ""
         vRight.DFlag = rs.Fields("DFlag").Value & ""
@@ -945,10 +945,9 @@ L1:
         gUFlag = vRight.UFlag
         gQFlag = vRight.QFlag
         gPFlag = vRight.PFlag
-        vOK = True
+        Return True
 L0:
         On Error Resume Next
-        cnt.Close()
         cnt = Nothing
         Return vOK
 L1:
