@@ -13,12 +13,12 @@ Public Enum DBType
     Access
 End Enum
 
-''' <summary>A record set read field by field; FitsRS implements it. Its default property is a field's name.</summary>
+''' <summary>A record set read field by field; FitsRS implements it. Its default property is a field's value, as FitsRS's is.</summary>
 Public Interface IRecordSetBase
-    Default ReadOnly Property FieldName(ByVal piIndex As Integer) As String
+    ReadOnly Property FieldName(ByVal piIndex As Integer) As String
     ReadOnly Property FieldCount As Integer
-    ReadOnly Property Item(ByVal piIndex As Integer) As String
-    ReadOnly Property Item(ByVal psFieldName As String) As String
+    Default ReadOnly Property Item(ByVal piIndex As Integer) As String
+    Default ReadOnly Property Item(ByVal psFieldName As String) As String
     ReadOnly Property DataType(ByVal piIndex As Integer) As FitsDataType
     ReadOnly Property IndexOf(ByVal psFieldName As String) As Integer
     ReadOnly Property IsNull As Boolean
