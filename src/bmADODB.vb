@@ -889,6 +889,7 @@ L1:
         WriteLog(HidePassword(cnt.ConnectionString))
         If rs.EOF Then
             psRetMsg = "ErrorNoUserRec:" & gUserID
+            cnt.Close()
             Return False
         End If
         gUserPwd = rs.Fields("UserPwd").Value & ""
@@ -926,12 +927,14 @@ L1:
 
         If rs.EOF Then
             psRetMsg = "ErrorNoRightRec:" & gGrpID & "-" & vProgID
+            cnt.Close()
             Return False
         End If
 
         vRight.RFlag = rs.Fields("RFlag").Value & ""
         If vRight.RFlag = "N" Then
             psRetMsg = "ErrorNoRunRight"
+            cnt.Close()
             Return False
         End If
         vRight.AFlag = rs.Fields("AFlag").Value & ""
@@ -945,9 +948,11 @@ L1:
         gUFlag = vRight.UFlag
         gQFlag = vRight.QFlag
         gPFlag = vRight.PFlag
+        cnt.Close()
         Return True
 L0:
         On Error Resume Next
+        cnt.Close()
         cnt = Nothing
         Return vOK
 L1:
