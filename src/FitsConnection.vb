@@ -86,15 +86,15 @@ Public Class FitsConnection
 
         If psCntStr = "" Then
 
-            Dim s1 As Object
-            s1 = mCnt.Provider
+            Dim sProvider As Object
+            sProvider = mCnt.Provider
             sConnectInfo = mCnt.ConnectionString
             If InStr(1, sConnectInfo, "PostgreSQL", CompareMethod.Text) > 1 Then
                 sCnt = "POSTGRE"
             ElseIf InStr(1, sConnectInfo, "SQLite3", CompareMethod.Text) > 1 Then
                 sCnt = "SQLITE3"
             Else
-                sCnt = UCase(Left(s1, 7))
+                sCnt = UCase(Left(sProvider, 7))
             End If
         Else
             If InStr(1, psCntStr, "PostgreSQL", CompareMethod.Text) > 1 Then

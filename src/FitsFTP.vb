@@ -341,7 +341,7 @@ ErrHand:
         Dim lsPath As String
         Dim lsError, lsFileName As String
         Dim lnRet As Integer
-        Dim lvRet2 As Boolean
+        Dim lvNext As Boolean
         GetRenameFile = False
         lnSeek = 0
 
@@ -405,7 +405,7 @@ ErrHand:
             End If
 
             lpFile.cFileName = New String(vbNullChar, MAX_PATH)
-            lvRet2 = bmFitsFTP.InternetFindNextFile(lnSeek, lpFile)
+            lvNext = bmFitsFTP.InternetFindNextFile(lnSeek, lpFile)
             lsFileName = lpFile.cFileName
         Loop
 

@@ -240,28 +240,28 @@ L1:
         Else
             vSQL = vSQL & " WHERE ParamID = " & QuotStr(psParamID)
         End If
-        Dim av As Integer = 0
+        Dim vCnt As Integer = 0
         Try
             If pCnt Is Nothing = False Then
-                pCnt.Execute(vSQL, av)
+                pCnt.Execute(vSQL, vCnt)
             Else
-                gCnt.Execute(vSQL, av)
+                gCnt.Execute(vSQL, vCnt)
             End If
 
         Catch ex As Exception
             WriteErr(ex, "bmADBODB.SetParamValue")
         End Try
-        If av < 1 Then
+        If vCnt < 1 Then
             vSQL = "INSERT INTO xxPARAM (ParamID, ParamValue, FileDate) " _
                 & " VALUES ( " & QuotStr(psParamID) _
                 & " , " & QuotStr(psParamValue) _
                 & " , " & gGetDate & ")"
             If pCnt Is Nothing = False Then
-                pCnt.Execute(vSQL, av)
+                pCnt.Execute(vSQL, vCnt)
             Else
-                gCnt.Execute(vSQL, av)
+                gCnt.Execute(vSQL, vCnt)
             End If
-            If av < 1 Then Return False
+            If vCnt < 1 Then Return False
         End If
         Return True
     End Function
