@@ -170,7 +170,7 @@ Public Class FitsConnection
     Public ReadOnly Property IsOpen As Boolean
         Get
             If mCnt Is Nothing Then Return False
-            If mCnt.State <> 1 Then Return False
+            If mCnt.State <> ObjectStateEnum.adStateOpen Then Return False
             Return True
         End Get
     End Property
@@ -200,7 +200,7 @@ Public Class FitsConnection
         Try
             Dim rs As New ADODB.Recordset
             rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-            rs.Open(sSQL, mCnt, CursorTypeEnum.adOpenStatic, 1)
+            rs.Open(sSQL, mCnt, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockReadOnly)
             Return New FitsRS(rs, , True)
         Catch e As Exception
             WriteErr(e, sSQL)

@@ -526,13 +526,13 @@ L1:
                         If vLine <> "" Then vLine = vLine & ","
                         vType = pRst.Fields(i).Type
                         Select Case vType
-                            Case 20, 2, 3, 16 'numeric
+                            Case ADODB.DataTypeEnum.adBigInt, ADODB.DataTypeEnum.adSmallInt, ADODB.DataTypeEnum.adInteger, ADODB.DataTypeEnum.adTinyInt 'numeric
                                 vLine = vLine & pRst.Fields(i).Value
-                            Case 17, 18, 19, 21 'numeric
+                            Case ADODB.DataTypeEnum.adUnsignedTinyInt, ADODB.DataTypeEnum.adUnsignedSmallInt, ADODB.DataTypeEnum.adUnsignedInt, ADODB.DataTypeEnum.adUnsignedBigInt 'numeric
                                 vLine = vLine & pRst.Fields(i).Value
-                            Case 131, 6, 14 'Decimal
+                            Case ADODB.DataTypeEnum.adNumeric, ADODB.DataTypeEnum.adCurrency, ADODB.DataTypeEnum.adDecimal 'Decimal
                                 vLine = vLine & pRst.Fields(i).Value
-                            Case 4, 5
+                            Case ADODB.DataTypeEnum.adSingle, ADODB.DataTypeEnum.adDouble
                                 vLine = vLine & pRst.Fields(i).Value
                             Case Else
                                 vVal = pRst.Fields(i).Value
@@ -1011,23 +1011,23 @@ L1:
                     vValue = pRST.Fields(vi).Value & ""
                     vType = pRST.Fields(vi).Type
                     Select Case vType
-                        Case 8, 129, 201, 203
+                        Case ADODB.DataTypeEnum.adBSTR, ADODB.DataTypeEnum.adChar, ADODB.DataTypeEnum.adLongVarChar, ADODB.DataTypeEnum.adLongVarWChar
                             vValue = QuotStr(vValue)
-                        Case 200, 202, 130
+                        Case ADODB.DataTypeEnum.adVarChar, ADODB.DataTypeEnum.adVarWChar, ADODB.DataTypeEnum.adWChar
                             vValue = QuotStr(vValue)
-                        Case 7, 133, 135, 134
+                        Case ADODB.DataTypeEnum.adDate, ADODB.DataTypeEnum.adDBDate, ADODB.DataTypeEnum.adDBTimeStamp, ADODB.DataTypeEnum.adDBTime
                             If vValue = "" Then
                                 vValue = "NULL"
                             Else
                                 vValue = QuotStr(Format(vValue, "yyyy/MM/dd HH:mm:ss"))
                             End If
-                        Case 3, 20, 6, 14, 131 'numeric
+                        Case ADODB.DataTypeEnum.adInteger, ADODB.DataTypeEnum.adBigInt, ADODB.DataTypeEnum.adCurrency, ADODB.DataTypeEnum.adDecimal, ADODB.DataTypeEnum.adNumeric 'numeric
                             vValue = Val(vValue)
-                        Case 4, 5, 2, 16 'numeric
+                        Case ADODB.DataTypeEnum.adSingle, ADODB.DataTypeEnum.adDouble, ADODB.DataTypeEnum.adSmallInt, ADODB.DataTypeEnum.adTinyInt 'numeric
                             vValue = Val(vValue)
-                        Case 21, 19 'numeric
+                        Case ADODB.DataTypeEnum.adUnsignedBigInt, ADODB.DataTypeEnum.adUnsignedInt 'numeric
                             vValue = Val(vValue)
-                        Case 17, 18 'numeric
+                        Case ADODB.DataTypeEnum.adUnsignedTinyInt, ADODB.DataTypeEnum.adUnsignedSmallInt 'numeric
                             vValue = Val(vValue)
                     End Select
                     If vi = vBeginIndex Then

@@ -11,6 +11,7 @@ Public Enum CursorTypeEnum
 End Enum
 
 Public Enum LockTypeEnum
+    adLockReadOnly = 1
     adLockPessimistic = 2
 End Enum
 
@@ -21,6 +22,7 @@ Public Enum DataTypeEnum
     adDouble = 5
     adCurrency = 6
     adDate = 7
+    adBSTR = 8
     adDecimal = 14
     adTinyInt = 16
     adUnsignedTinyInt = 17
@@ -39,6 +41,7 @@ Public Enum DataTypeEnum
     adVarChar = 200
     adLongVarChar = 201
     adVarWChar = 202
+    adLongVarWChar = 203
 End Enum
 
 Public Class Recordset
