@@ -978,7 +978,7 @@ Public Class FitsGrid
         Get
             ' CInt of True is -1 in Visual Basic, so a selected row reports -1 and an unselected
             ' one 0.
-            Return CInt(CBool(_Grid.IsSelected(piRow)))
+            Return CInt(_Grid.IsSelected(piRow))
         End Get
     End Property
 

@@ -11,7 +11,6 @@ Module bmADODB
 
     Public Function CheckDBSizeMB(Optional ByVal piMaxDBSize As Integer = 1024, Optional pCnt As ADODB.Connection = Nothing) As Object
         On Error GoTo L1
-        Dim vMax As Integer : vMax = piMaxDBSize
         Dim rsDB As ADODB.Recordset
         Dim vDBMB As Decimal
         Dim vChkDBSize As Object
@@ -31,7 +30,7 @@ Module bmADODB
         Else
             vDBMB = Val(rsDB.Fields(0).Value & "")
         End If
-        If vDBMB < vMax Then
+        If vDBMB < piMaxDBSize Then
         Else
             vChkDBSize = True
         End If
@@ -305,10 +304,9 @@ L1:
         ConnectADO = False
         pCnt = New ADODB.Connection
         DoEvents()
-        Dim pvTimeoutStore As Integer : pvTimeoutStore = pvTimeOut
         Try
             pCnt.ConnectionString = psCntStr
-            pCnt.ConnectionTimeout = pvTimeoutStore
+            pCnt.ConnectionTimeout = pvTimeOut
             pCnt.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             pCnt.CommandTimeout = 30
             pCnt.Open()
@@ -322,7 +320,6 @@ L1:
     End Function
     Public Function ConnectADO2(ByVal psCntStr As String, ByRef pCnt As ADODB.Connection, Optional ByVal pvTimeOut As Integer = 10) As Boolean
         ConnectADO2 = False
-        Dim pvTimeoutStore As Integer : pvTimeoutStore = pvTimeOut
         Try
             pCnt = New ADODB.Connection
             DoEvents()
@@ -335,7 +332,7 @@ L1:
         Catch ex As Exception
             ErrorSave("ConnectADO2_1")
             Try
-                pCnt.ConnectionTimeout = pvTimeoutStore
+                pCnt.ConnectionTimeout = pvTimeOut
                 pCnt.Open()
                 Return True
             Catch ex2 As Exception

@@ -49,7 +49,7 @@ Public Class FitsRS : Implements IRecordSetBase
     Public ReadOnly Property FieldCount As Integer Implements IRecordSetBase.FieldCount
         Get
             ' With no recordset the count is 0.
-            If IsNull Then Return False
+            If IsNull Then Return 0
             Return _recordSet.Fields.Count
         End Get
     End Property
@@ -424,8 +424,7 @@ Public Class FitsRS : Implements IRecordSetBase
             ' Export starts at the current record, not the first, and leaves the recordset at EOF.
             ' Writing it again needs MoveFirst, which only a client recordset allows.
             Do While EOF = False '每一筆資料
-                Dim lsLine1 = WriteToLine(pbQuot, psSeparator)
-                lsw.WriteLine(lsLine1)
+                lsw.WriteLine(WriteToLine(pbQuot, psSeparator))
                 MoveNext()
             Loop
         Catch ex As Exception

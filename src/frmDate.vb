@@ -110,7 +110,7 @@ Public Class frmDate
     Private Sub cmdDate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' The Tag holds the date text made in SetCalendar, and that text is what DatePicked
         ' returns.
-        _datePicked = (TryCast(sender, Windows.Forms.Button)).Tag
+        _datePicked = TryCast(sender, Button).Tag
         DialogResult = System.Windows.Forms.DialogResult.OK
     End Sub
 
